@@ -51,7 +51,7 @@ Public Class Form1
         sfd.Filter = "PNG Images (*.png)|*.png|TIFF Images (*.tif)|*.tif||"
         Dim dlg As DialogResult = sfd.ShowDialog() 'gets result from user
         If dlg = DialogResult.OK Then
-            bmp.Save(sfd.FileName) 'saves the bitmap if user clicks ok.
+            bmp.Save(sfd.FileName, If(sfd.FilterIndex = 2, Imaging.ImageFormat.Tiff, Imaging.ImageFormat.Png)) 'saves the bitmap in the chosen type if user clicks ok.
         End If
 
     End Sub
