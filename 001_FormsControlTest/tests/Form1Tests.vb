@@ -70,6 +70,8 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub Program_StartsWithItsWindow()
+        form.Close() ' so that the only window of this title is the program's
+        Application.DoEvents()
         Dim program As Process = Process.Start("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FormsControlTest.exe") & """")
         Try
             Threading.Thread.Sleep(5000)
