@@ -150,10 +150,11 @@ Public Class Form1Tests
     Public Sub Save_WritesTheChosenType()
         Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Directory.CreateDirectory(folder)
-        For Each type As Integer In {0, 1}
+        For Each choice As Integer In {0, 1}
             Answer("Save As", Sub(dialog)
+                       ' Mono's dialog holds the type ComboBox first, then the file name one.
                        Dim boxes = dialog.Controls.OfType(Of ComboBox)().ToList()
-                       boxes(0).SelectedIndex = type
+                       boxes(0).SelectedIndex = choice
                        boxes(1).Text = Path.Combine(folder, "barcode")
                        ClickIn(dialog, "Save")
                    End Sub)
