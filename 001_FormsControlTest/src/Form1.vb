@@ -36,6 +36,10 @@ Public Class Form1
         Me.refresh_Click(Nothing, Nothing)
         ' Rendered at the printer's horizontal DPI so modules line up with device dots.
         Dim barcode As Bitmap = CodeEAN1.createCode(e.Graphics.DpiX) 'gets a bitmap from the component
+        If barcode Is Nothing Then 'the code rejects the data, so the job is cancelled
+            e.Cancel = True
+            Return
+        End If
 
         ' From here on the 20,20 below is in millimetres.
         e.Graphics.PageUnit = GraphicsUnit.Millimeter 'uses millimeters
@@ -47,12 +51,14 @@ Public Class Form1
         Me.refresh_Click(Nothing, Nothing)
         ' The bitmap is built before the dialog, so it is built even when the user cancels.
         Dim bmp As Bitmap = CodeEAN1.createCode(300) 'creates bitmap at 300DPI
+        If bmp Is Nothing Then Return 'the code rejects the data, so there is nothing to save
         Dim sfd As New SaveFileDialog() 'opens a savefile dialog
         sfd.Filter = "PNG Images (*.png)|*.png|TIFF Images (*.tif)|*.tif||"
         Dim dlg As DialogResult = sfd.ShowDialog() 'gets result from user
         If dlg = DialogResult.OK Then
             bmp.Save(sfd.FileName, If(sfd.FilterIndex = 2, Imaging.ImageFormat.Tiff, Imaging.ImageFormat.Png)) 'saves the bitmap in the chosen type if user clicks ok.
         End If
+        bmp.Dispose()
 
     End Sub
 
@@ -66,10 +72,10 @@ Public Class Form1
         CodeEAN1.dataToEncode = dataToEncode.Text 'changes the barcode to take the specified data
         CodeEAN1.addon = addon.Text ' Changes the addon
         CodeEAN1.priceText = priceText.Text 'changes the price text
-        ' Text is converted to Single implicitly, so empty or non-numeric text throws
-        ' InvalidCastException here.
-        CodeEAN1.moduleHeight = moduleHeight.Text 'changes the moduleHeight
-        CodeEAN1.moduleWidth = moduleWidth.Text 'changes the module width
+        ' Empty or non-numeric text leaves the control's size as it was.
+        Dim millimetres As Single
+        If Single.TryParse(moduleHeight.Text, millimetres) Then CodeEAN1.moduleHeight = millimetres 'changes the moduleHeight
+        If Single.TryParse(moduleWidth.Text, millimetres) Then CodeEAN1.moduleWidth = millimetres 'changes the module width
 
         If safeMode.Checked = True Then
             CodeEAN1.safeMode = True

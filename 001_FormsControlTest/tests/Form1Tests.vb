@@ -50,7 +50,7 @@ Public Class Form1Tests
     End Function
 
     ' Answers the dialog with this title once the program opens it, from the dialog's message loop.
-    Private Sub Answer(title As String, action As Action(Of Form))
+    Private Function Answer(title As String, action As Action(Of Form)) As Timer
         Dim timer As New Timer With {.Interval = 300}
         AddHandler timer.Tick, Sub()
                                    For Each dialog As Form In Application.OpenForms
@@ -62,7 +62,8 @@ Public Class Form1Tests
                                    Next
                                End Sub
         timer.Start()
-    End Sub
+        Return timer
+    End Function
 
     Private Shared Sub ClickIn(dialog As Form, text As String)
         dialog.Controls.OfType(Of Button)().First(Function(b) b.Text = text).PerformClick()
@@ -129,6 +130,11 @@ Public Class Form1Tests
         Assert.Equal(Ean13Size, RefreshWith("401234567890").Size)
         CType(form.Controls("safeMode"), CheckBox).Checked = False
         ' (95 × 0.5 + 3 × 0.5 / 0.33 + 10) mm by (20 + 10 + 5.35) mm, without a click on Refresh.
+        Assert.Equal(New Size(732, 417), Code.createCode(300).Size)
+        ' Text that is not a number keeps the sizes the control has.
+        Type("moduleWidth", "")
+        Type("moduleHeight", "20 mm")
+        Click("refresh")
         Assert.Equal(New Size(732, 417), Code.createCode(300).Size)
     End Sub
 
@@ -198,5 +204,21 @@ Public Class Form1Tests
                 Next
             Next
         Next
+    End Sub
+
+    <Fact>
+    Public Sub SaveAndPrint_WithRejectedInput_WriteNothing()
+        Dim target As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() & ".png")
+        Type("dataToEncode", "12345")
+        Using Answer("Save As", Sub(dialog)
+                                    dialog.Controls.OfType(Of ComboBox)()(1).Text = target
+                                    ClickIn(dialog, "Save")
+                                End Sub)
+            Click("save")
+        End Using
+        Assert.False(File.Exists(target))
+        Using Answer("Print", Sub(dialog) ClickIn(dialog, "OK"))
+            Click("print")
+        End Using
     End Sub
 End Class

@@ -365,6 +365,7 @@ namespace VelreRix.Forms_Control_EAN
             // The background is filled first, so a null bitmap or a swallowed exception leaves a
             // plain white control.
             e.Graphics.FillRectangle(white, 0, 0, Width, Height);
+            white.Dispose();
 
             // Any exception from createCode or DrawImage is swallowed, including DrawImage's on a
             // null bitmap.
@@ -374,6 +375,7 @@ namespace VelreRix.Forms_Control_EAN
                 // display rather than the control's size.
                 Bitmap bmp = createCode(e.Graphics.DpiX);
                 e.Graphics.DrawImage(bmp, new Point(0, 0));
+                bmp.Dispose();
             }
             catch
             {
@@ -533,7 +535,7 @@ namespace VelreRix.Forms_Control_EAN
             drawingContext.PageUnit = GraphicsUnit.Millimeter;
 
             // set up defaults
-            drawingContext.FillRectangle(new SolidBrush(Color.White),
+            drawingContext.FillRectangle(Brushes.White,
                   new Rectangle(0, 0, (int)width, (int)height));
 
             // resolution based on PPI of the target device
@@ -682,6 +684,11 @@ namespace VelreRix.Forms_Control_EAN
                                                     _marginY));
             }
 
+            drawingContext.Dispose();
+            finalBrush.Dispose();
+            pen.Dispose();
+            font.Dispose();
+            followers.Dispose();
             return symbol;
         }
 
@@ -760,7 +767,7 @@ namespace VelreRix.Forms_Control_EAN
             drawingContext.PageUnit = GraphicsUnit.Millimeter;
 
             // set up defaults
-            drawingContext.FillRectangle(new SolidBrush(Color.White),
+            drawingContext.FillRectangle(Brushes.White,
                   new Rectangle(0, 0, (int)width, (int)height));
 
             // resolution based on PPI of the target device
@@ -893,6 +900,11 @@ namespace VelreRix.Forms_Control_EAN
                                                     _marginY));
             }
 
+            drawingContext.Dispose();
+            finalBrush.Dispose();
+            pen.Dispose();
+            font.Dispose();
+            followers.Dispose();
             return symbol;
         }
 
@@ -952,7 +964,7 @@ namespace VelreRix.Forms_Control_EAN
             drawingContext.PageUnit = GraphicsUnit.Millimeter;
 
             // set up defaults
-            drawingContext.FillRectangle(new SolidBrush(Color.White),
+            drawingContext.FillRectangle(Brushes.White,
                   new Rectangle(0, 0, (int)width, (int)height));
 
             // resolution based on PPI of the target device
@@ -1016,6 +1028,10 @@ namespace VelreRix.Forms_Control_EAN
                     pt.X += (4.0f * module_w);
             }
 
+            drawingContext.Dispose();
+            finalBrush.Dispose();
+            pen.Dispose();
+            font.Dispose();
             return symbol;
         }
 
@@ -1073,7 +1089,7 @@ namespace VelreRix.Forms_Control_EAN
             drawingContext.PageUnit = GraphicsUnit.Millimeter;
 
             // set up defaults
-            drawingContext.FillRectangle(new SolidBrush(Color.White),
+            drawingContext.FillRectangle(Brushes.White,
                   new Rectangle(0, 0, (int)width, (int)height));
 
             // resolution based on PPI of the target device
@@ -1142,6 +1158,10 @@ namespace VelreRix.Forms_Control_EAN
                 }
             }
 
+            drawingContext.Dispose();
+            finalBrush.Dispose();
+            pen.Dispose();
+            font.Dispose();
             return symbol;
         }
 
@@ -1461,6 +1481,11 @@ namespace VelreRix.Forms_Control_EAN
         {
             if (data.Length != 5)
                 return null;
+            foreach (char c in data)
+            {
+                if (c < '0' || c > '9')
+                    return null;
+            }
 
             char[] bit_pattern = new char[PATLEN_ADDON5];
             int[] pbuf = new int[5 * 4];
@@ -1483,7 +1508,6 @@ namespace VelreRix.Forms_Control_EAN
             int tmp5;
             for (int i = 0; i < 5; i++)
             {
-                // A non-digit character makes vchar out of range, so the charset lookup throws.
                 char vchar = (char)((int)data[i] - (int)'0');
                 tmp5 = addon5Parity[tmp4, i];
                 for (int j = 0; j < 4; j++)

@@ -90,6 +90,7 @@ public class CodeEANTests
             Assert.Equal(isbn, Render(data).Size);
         Assert.Equal(new Size(1484, 1017), Render("0-306-40615-2", "52495").Size);
         Assert.Equal(isbn, Render("0-306-40615-2", "5249").Size);
+        Assert.Null(Render("0-306-40615-2", "5249X"));
 
         foreach (string data in new[] { "", "12345", "4012345678X01", "55-12345", "0-306-406-1", "0-306-40615-27" })
             Assert.Null(Render(data));
