@@ -474,7 +474,7 @@ namespace VelreRix.Forms_Control_EAN
                 return null;
             char[] cPattern = new char[14];
             trimmed.CopyTo(0, cPattern, 0, 12);
-            cPattern[12] = (char)((int)'0' + checksum);
+            cPattern[12] = (char)('0' + checksum);
             string pattern = new string(cPattern, 0, 13);
             char[] bitpattern = _bitpattern_ean13(pattern);
             if (bitpattern == null)
@@ -714,7 +714,7 @@ namespace VelreRix.Forms_Control_EAN
                 return null;
             char[] cPattern = new char[14];
             trimmed.CopyTo(0, cPattern, 0, 12);
-            cPattern[12] = (char)((int)'0' + checksum);
+            cPattern[12] = (char)('0' + checksum);
             string pattern = new string(cPattern, 0, 13);
             char[] bitpattern = _bitpattern_ean13(pattern);
             if (bitpattern == null)
@@ -926,7 +926,7 @@ namespace VelreRix.Forms_Control_EAN
             // Only the first 7 digits are kept. An 8th digit is replaced by the computed check
             // digit.
             data.CopyTo(0, cPattern, 0, 7);
-            cPattern[7] = (char)((int)'0' + checksum);
+            cPattern[7] = (char)('0' + checksum);
             string pattern = new string(cPattern, 0, 8);
             char[] bitpattern = _bitpattern_ean8(pattern);
             if (bitpattern == null)
@@ -1051,7 +1051,7 @@ namespace VelreRix.Forms_Control_EAN
                 return null;
             char[] cPattern = new char[14];
             data.CopyTo(0, cPattern, 0, 12);
-            cPattern[12] = (char)((int)'0' + checksum);
+            cPattern[12] = (char)('0' + checksum);
             string pattern = new string(cPattern, 0, 13);
             char[] bitpattern = _bitpattern_ean13(pattern);
             if (bitpattern == null)
@@ -1176,7 +1176,7 @@ namespace VelreRix.Forms_Control_EAN
             int result = 0;
             for (int i = index; i < pattern.Length; i++)
             {
-                if (pattern[i] == (char)'1')
+                if (pattern[i] == '1')
                     result++;
                 else
                 {
@@ -1224,12 +1224,12 @@ namespace VelreRix.Forms_Control_EAN
 
             // The first digit gets no bars. It only selects, via firstDigitParity, which of the
             // six left characters use set B.
-            int firstdigit = (int)data[0] - (int)'0';
+            int firstdigit = data[0] - '0';
 
             int inext = 1;
             for (int current_digit = 0; current_digit < 12; current_digit++)
             {
-                char vchar = (char)((int)data[inext] - (int)'0');
+                char vchar = (char)(data[inext] - '0');
 
                 int p1;
                 if (current_digit < 6)
@@ -1255,9 +1255,9 @@ namespace VelreRix.Forms_Control_EAN
             }
 
             // Left guard 101.
-            bit_pattern[0] = (char)'1';
-            bit_pattern[1] = (char)'0';
-            bit_pattern[2] = (char)'1';
+            bit_pattern[0] = '1';
+            bit_pattern[1] = '0';
+            bit_pattern[2] = '1';
 
             int outindex = 3;
             for (int i = 0; i < 48; i++)
@@ -1270,16 +1270,16 @@ namespace VelreRix.Forms_Control_EAN
                     if (i < 24)
                     {
                         if ((i & 1) == 0x01)
-                            bit_pattern[outindex] = (char)'1';
+                            bit_pattern[outindex] = '1';
                         else
-                            bit_pattern[outindex] = (char)'0';
+                            bit_pattern[outindex] = '0';
                     }
                     else
                     {
                         if ((i & 1) == 0x01)
-                            bit_pattern[outindex] = (char)'0';
+                            bit_pattern[outindex] = '0';
                         else
-                            bit_pattern[outindex] = (char)'1';
+                            bit_pattern[outindex] = '1';
                     }
 
                     outindex++;
@@ -1289,20 +1289,20 @@ namespace VelreRix.Forms_Control_EAN
                 // guard 01010 is inserted.
                 if (i == 23)
                 {
-                    bit_pattern[outindex] = (char)'0';
-                    bit_pattern[outindex + 1] = (char)'1';
-                    bit_pattern[outindex + 2] = (char)'0';
-                    bit_pattern[outindex + 3] = (char)'1';
-                    bit_pattern[outindex + 4] = (char)'0';
+                    bit_pattern[outindex] = '0';
+                    bit_pattern[outindex + 1] = '1';
+                    bit_pattern[outindex + 2] = '0';
+                    bit_pattern[outindex + 3] = '1';
+                    bit_pattern[outindex + 4] = '0';
                     outindex += 5;
                 }
             }
 
             // outindex is 92 here, because each charset row sums to 7 modules, so the right guard
             // fills modules 92..94.
-            bit_pattern[outindex] = (char)'1';
-            bit_pattern[outindex + 1] = (char)'0';
-            bit_pattern[outindex + 2] = (char)'1';
+            bit_pattern[outindex] = '1';
+            bit_pattern[outindex + 1] = '0';
+            bit_pattern[outindex + 2] = '1';
 
             return bit_pattern;
         }
@@ -1321,16 +1321,16 @@ namespace VelreRix.Forms_Control_EAN
 
             for (int current_digit = 0; current_digit < data.Length; current_digit++)
             {
-                char vchar = (char)((int)data[current_digit] - (int)'0');
+                char vchar = (char)(data[current_digit] - '0');
                 for (int index = 0; index < 4; index++)
                 {
                     pbuf[current_digit * 4 + index] = charsetA[vchar, index];
                 }
             }
 
-            bit_pattern[0] = (char)'1';
-            bit_pattern[1] = (char)'0';
-            bit_pattern[2] = (char)'1';
+            bit_pattern[0] = '1';
+            bit_pattern[1] = '0';
+            bit_pattern[2] = '1';
 
             int outindex = 3;
             for (int i = 0; i < 32; i++)
@@ -1342,16 +1342,16 @@ namespace VelreRix.Forms_Control_EAN
                     if (i < 16)
                     {
                         if ((i & 1) == 0x01)
-                            bit_pattern[outindex] = (char)'1';
+                            bit_pattern[outindex] = '1';
                         else
-                            bit_pattern[outindex] = (char)'0';
+                            bit_pattern[outindex] = '0';
                     }
                     else
                     {
                         if ((i & 1) == 0x01)
-                            bit_pattern[outindex] = (char)'0';
+                            bit_pattern[outindex] = '0';
                         else
-                            bit_pattern[outindex] = (char)'1';
+                            bit_pattern[outindex] = '1';
                     }
 
                     outindex++;
@@ -1360,18 +1360,18 @@ namespace VelreRix.Forms_Control_EAN
                 // The centre guard follows the 16th width, after the fourth digit.
                 if (i == 15)
                 {
-                    bit_pattern[outindex] = (char)'0';
-                    bit_pattern[outindex + 1] = (char)'1';
-                    bit_pattern[outindex + 2] = (char)'0';
-                    bit_pattern[outindex + 3] = (char)'1';
-                    bit_pattern[outindex + 4] = (char)'0';
+                    bit_pattern[outindex] = '0';
+                    bit_pattern[outindex + 1] = '1';
+                    bit_pattern[outindex + 2] = '0';
+                    bit_pattern[outindex + 3] = '1';
+                    bit_pattern[outindex + 4] = '0';
                     outindex += 5;
                 }
             }
 
-            bit_pattern[outindex] = (char)'1';
-            bit_pattern[outindex + 1] = (char)'0';
-            bit_pattern[outindex + 2] = (char)'1';
+            bit_pattern[outindex] = '1';
+            bit_pattern[outindex + 1] = '0';
+            bit_pattern[outindex + 2] = '1';
 
             return bit_pattern;
         }
@@ -1390,8 +1390,8 @@ namespace VelreRix.Forms_Control_EAN
             // The character sets follow the addon's value modulo 4. int.Parse throws
             // FormatException on a non-numeric string.
             int tmp = int.Parse(data) % 4;
-            int d1 = (int)data[0] - (int)'0';
-            int d2 = (int)data[1] - (int)'0';
+            int d1 = data[0] - '0';
+            int d2 = data[1] - '0';
             int[] addon2table = new int[8]; 
 
             switch (tmp)
@@ -1441,10 +1441,10 @@ namespace VelreRix.Forms_Control_EAN
             System.Array.Copy(addon2table, 0, pbuf, 0, 8);
 
             // Addon start pattern 1011. There is no trailing guard.
-            bit_pattern[0] = (char)'1';
-            bit_pattern[1] = (char)'0';
-            bit_pattern[2] = (char)'1';
-            bit_pattern[3] = (char)'1';
+            bit_pattern[0] = '1';
+            bit_pattern[1] = '0';
+            bit_pattern[2] = '1';
+            bit_pattern[3] = '1';
 
             int outindex = 4;
             for (int i = 0; i < 8; i++)
@@ -1454,9 +1454,9 @@ namespace VelreRix.Forms_Control_EAN
                     // Odd widths are bars, so every addon character starts with a space, the same
                     // as the left half of EAN-13.
                     if ((i & 1) == 0x01)
-                        bit_pattern[outindex] = (char)'1';
+                        bit_pattern[outindex] = '1';
                     else
-                        bit_pattern[outindex] = (char)'0';
+                        bit_pattern[outindex] = '0';
 
                     outindex++;
                 }
@@ -1464,8 +1464,8 @@ namespace VelreRix.Forms_Control_EAN
                 // The 01 separator sits between the two characters only.
                 if (i == 3)
                 {
-                    bit_pattern[outindex] = (char)'0';
-                    bit_pattern[outindex + 1] = (char)'1';
+                    bit_pattern[outindex] = '0';
+                    bit_pattern[outindex + 1] = '1';
                     outindex += 2;
                 }
             }
@@ -1493,12 +1493,12 @@ namespace VelreRix.Forms_Control_EAN
             // Weighted sum with weight 9 on the 2nd and 4th digits and 3 on the 1st, 3rd and 5th.
             // The last decimal digit selects the parity row. For "52495": (2+9)·9 + (5+4+5)·3 =
             // 141, which gives row 1.
-            int tmp1 = (int)data[1] - (int)'0';
-            tmp1 += ((int)data[3] - (int)'0');
+            int tmp1 = data[1] - '0';
+            tmp1 += data[3] - '0';
 
-            int tmp2 = (int)data[0] - (int)'0';
-            tmp2 += ((int)data[2] - (int)'0');
-            tmp2 += ((int)data[4] - (int)'0');
+            int tmp2 = data[0] - '0';
+            tmp2 += data[2] - '0';
+            tmp2 += data[4] - '0';
 
             int tmp3 = (tmp1 * 9) + (tmp2 * 3);
 
@@ -1508,7 +1508,7 @@ namespace VelreRix.Forms_Control_EAN
             int tmp5;
             for (int i = 0; i < 5; i++)
             {
-                char vchar = (char)((int)data[i] - (int)'0');
+                char vchar = (char)(data[i] - '0');
                 tmp5 = addon5Parity[tmp4, i];
                 for (int j = 0; j < 4; j++)
                 {
@@ -1519,10 +1519,10 @@ namespace VelreRix.Forms_Control_EAN
                 }
             }
 
-            bit_pattern[0] = (char)'1';
-            bit_pattern[1] = (char)'0';
-            bit_pattern[2] = (char)'1';
-            bit_pattern[3] = (char)'1';
+            bit_pattern[0] = '1';
+            bit_pattern[1] = '0';
+            bit_pattern[2] = '1';
+            bit_pattern[3] = '1';
 
             int outindex = 4;
             for (int i = 0; i < 5 * 4; i++)
@@ -1530,9 +1530,9 @@ namespace VelreRix.Forms_Control_EAN
                 for (int j = 0; j < pbuf[i]; j++)
                 {
                     if ((i & 1) == 0x01)
-                        bit_pattern[outindex] = (char)'1';
+                        bit_pattern[outindex] = '1';
                     else
-                        bit_pattern[outindex] = (char)'0';
+                        bit_pattern[outindex] = '0';
 
                     outindex++;
                 }
@@ -1544,8 +1544,8 @@ namespace VelreRix.Forms_Control_EAN
                     || i == 3 + 4 * 2
                     || i == 3 + 4 * 3)
                 {
-                    bit_pattern[outindex] = (char)'0';
-                    bit_pattern[outindex + 1] = (char)'1';
+                    bit_pattern[outindex] = '0';
+                    bit_pattern[outindex + 1] = '1';
                     outindex += 2;
                 }
             }
@@ -1575,11 +1575,11 @@ namespace VelreRix.Forms_Control_EAN
             // (5+2+4) = 53, so the check digit is 7.
             for (int i = 6; i >= 0; i--)
             {
-                digit = (char)((int)data[i] - (int)'0');
+                digit = (char)(data[i] - '0');
                 if ((i & 0x01) == 0x01)
-                    sum += (int)digit;
+                    sum += digit;
                 else
-                    sum += (int)digit * 3;
+                    sum += digit * 3;
             }
 
             // Maps a sum ending in 0 to check digit 0 instead of 10.
@@ -1611,11 +1611,11 @@ namespace VelreRix.Forms_Control_EAN
             // + 22·3 = 93, so the check digit is 7.
             for (int i = 11; i >= 0; i--)
             {
-                digit = (char)((int)data[i] - (int)'0');
+                digit = (char)(data[i] - '0');
                 if ((i & 0x01) == 0x01)
-                    sum += (int)digit * 3;
+                    sum += digit * 3;
                 else
-                    sum += (int)digit;
+                    sum += digit;
             }
 
             int mod = sum % 10;
