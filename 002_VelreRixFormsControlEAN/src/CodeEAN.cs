@@ -1231,21 +1231,21 @@ namespace VelreRix.Forms_Control_EAN
             {
                 char vchar = (char)(data[inext] - '0');
 
-                int p1;
+                int parity;
                 if (current_digit < 6)
                 {
-                    p1 = firstDigitParity[firstdigit, current_digit];
+                    parity = firstDigitParity[firstdigit, current_digit];
                 }
                 else
                 {
                     // Right-half characters always use set A widths, with colours inverted in the
                     // output loop below.
-                    p1 = 0;
+                    parity = 0;
                 }
 
                 for (int index = 0; index < 4; index++)
                 {
-                    if (p1 == 0)
+                    if (parity == 0)
                         pbuf[current_digit * 4 + index] = charsetA[vchar, index];
                     else
                         pbuf[current_digit * 4 + index] = charsetB[vchar, index];
@@ -1389,12 +1389,12 @@ namespace VelreRix.Forms_Control_EAN
 
             // The character sets follow the addon's value modulo 4. int.Parse throws
             // FormatException on a non-numeric string.
-            int tmp = int.Parse(data) % 4;
+            int parity_row = int.Parse(data) % 4;
             int d1 = data[0] - '0';
             int d2 = data[1] - '0';
             int[] addon2table = new int[8]; 
 
-            switch (tmp)
+            switch (parity_row)
             {
                 case 0:
                     addon2table[0] = charsetA[d1, 0];
@@ -1493,26 +1493,26 @@ namespace VelreRix.Forms_Control_EAN
             // Weighted sum with weight 9 on the 2nd and 4th digits and 3 on the 1st, 3rd and 5th.
             // The last decimal digit selects the parity row. For "52495": (2+9)·9 + (5+4+5)·3 =
             // 141, which gives row 1.
-            int tmp1 = data[1] - '0';
-            tmp1 += data[3] - '0';
+            int even_sum = data[1] - '0';
+            even_sum += data[3] - '0';
 
-            int tmp2 = data[0] - '0';
-            tmp2 += data[2] - '0';
-            tmp2 += data[4] - '0';
+            int odd_sum = data[0] - '0';
+            odd_sum += data[2] - '0';
+            odd_sum += data[4] - '0';
 
-            int tmp3 = (tmp1 * 9) + (tmp2 * 3);
+            int weighted_sum = (even_sum * 9) + (odd_sum * 3);
 
-            int tmp4 = tmp3 % 10;
+            int parity_row = weighted_sum % 10;
 
             
-            int tmp5;
+            int parity;
             for (int i = 0; i < 5; i++)
             {
                 char vchar = (char)(data[i] - '0');
-                tmp5 = addon5Parity[tmp4, i];
+                parity = addon5Parity[parity_row, i];
                 for (int j = 0; j < 4; j++)
                 {
-                    if (tmp5 == 0)
+                    if (parity == 0)
                         pbuf[i * 4 + j] = charsetA[vchar, j];
                     else
                         pbuf[i * 4 + j] = charsetB[vchar, j];
