@@ -361,11 +361,9 @@ namespace VelreRix.Forms_Control_EAN
         {
             base.OnPaint(e);
 
-            SolidBrush white = new SolidBrush(Color.White);
             // The background is filled first, so a null bitmap or a swallowed exception leaves a
             // plain white control.
-            e.Graphics.FillRectangle(white, 0, 0, Width, Height);
-            white.Dispose();
+            e.Graphics.FillRectangle(Brushes.White, 0, 0, Width, Height);
 
             // Any exception from createCode or DrawImage is swallowed, including DrawImage's on a
             // null bitmap.
@@ -547,7 +545,6 @@ namespace VelreRix.Forms_Control_EAN
 
             // prepare for drawing
             SolidBrush finalBrush = new SolidBrush(Color.Black);
-            Pen pen = new Pen(finalBrush, module_w);
 
             int counter = 0;
 
@@ -667,9 +664,7 @@ namespace VelreRix.Forms_Control_EAN
                                       7.0f * (module_w / 0.33f));
 
             // followers
-            string str2 = "ISBN ";
-            str2 += data;
-            drawingContext.DrawString(str2,
+            drawingContext.DrawString("ISBN " + data,
                                       followers,
                                       finalBrush,
                                       new PointF(_marginX + text_distance, _marginY));
@@ -686,7 +681,6 @@ namespace VelreRix.Forms_Control_EAN
 
             drawingContext.Dispose();
             finalBrush.Dispose();
-            pen.Dispose();
             font.Dispose();
             followers.Dispose();
             return symbol;
@@ -779,7 +773,6 @@ namespace VelreRix.Forms_Control_EAN
 
             // prepare for drawing
             SolidBrush finalBrush = new SolidBrush(Color.Black);
-            Pen pen = new Pen(finalBrush, module_w);
 
             int counter = 0;
 
@@ -884,9 +877,7 @@ namespace VelreRix.Forms_Control_EAN
                                       7.0f * (module_w / 0.33f));
 
             // followers
-            string str2 = "ISBN ";
-            str2 += data;
-            drawingContext.DrawString(str2,
+            drawingContext.DrawString("ISBN " + data,
                                       followers,
                                       finalBrush,
                                       new PointF(_marginX + text_distance, 
@@ -902,7 +893,6 @@ namespace VelreRix.Forms_Control_EAN
 
             drawingContext.Dispose();
             finalBrush.Dispose();
-            pen.Dispose();
             font.Dispose();
             followers.Dispose();
             return symbol;
@@ -976,7 +966,6 @@ namespace VelreRix.Forms_Control_EAN
 
             // prepare for drawing
             SolidBrush finalBrush = new SolidBrush(Color.Black);
-            Pen pen = new Pen(finalBrush, module_w);
 
             int counter = 0;
 
@@ -1030,7 +1019,6 @@ namespace VelreRix.Forms_Control_EAN
 
             drawingContext.Dispose();
             finalBrush.Dispose();
-            pen.Dispose();
             font.Dispose();
             return symbol;
         }
@@ -1101,7 +1089,6 @@ namespace VelreRix.Forms_Control_EAN
 
             // prepare for drawing
             SolidBrush finalBrush = new SolidBrush(Color.Black);
-            Pen pen = new Pen(finalBrush, module_w);
 
             int counter = 0;
 
@@ -1160,7 +1147,6 @@ namespace VelreRix.Forms_Control_EAN
 
             drawingContext.Dispose();
             finalBrush.Dispose();
-            pen.Dispose();
             font.Dispose();
             return symbol;
         }
