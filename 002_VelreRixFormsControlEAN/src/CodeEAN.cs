@@ -596,7 +596,7 @@ namespace VelreRix.Forms_Control_EAN
                 counter = 0;
 
                 // addon bars
-                basex_addon = _marginX + 95.0f * module_w + 2.0f * text_distance;
+                basex_addon = _marginX + PATLEN_EAN13 * module_w + 2.0f * text_distance;
                 for (int i = 0; i < PATLEN_ADDON5; i++)
                 {
                     // lookahead
@@ -818,7 +818,7 @@ namespace VelreRix.Forms_Control_EAN
                 counter = 0;
 
                 // addon bars
-                basex_addon = _marginX + 95.0f * module_w + 2.0f * text_distance;
+                basex_addon = _marginX + PATLEN_EAN13 * module_w + 2.0f * text_distance;
                 for (int i = 0; i < PATLEN_ADDON5; i++)
                 {
                     // lookahead
