@@ -498,11 +498,11 @@ namespace VelreRix.Forms_Control_EAN
             }
 
             // All text metrics scale with the module width relative to 0.33 mm. At 0.33 mm this
-            // gives a 10 pt font, a 3 mm quiet zone for the leading digit, and toutervalue of
+            // gives a 10 pt font, a 3 mm quiet zone for the leading digit, and a text height of
             // about 3.53 mm.
             float symbol_font_size = 10.0f * (module_w / 0.33f);            // pt
             float text_distance = 3.0f * (module_w / 0.33f);                // mm
-            float toutervalue = 0.35277778f * symbol_font_size;             // mm (1pt = 0.35277778mm)
+            float text_height = 0.35277778f * symbol_font_size;             // mm (1pt = 0.35277778mm)
 
             // symbol size in mm
             float width = PATLEN_EAN13 * module_w + text_distance + 2.0f * _marginX;
@@ -512,7 +512,7 @@ namespace VelreRix.Forms_Control_EAN
             }
             // Two text heights: one for the "ISBN" caption above the bars and one for the digits
             // below.
-            float height = module_h + 2.0f * _marginY + 2.0f * toutervalue;
+            float height = module_h + 2.0f * _marginY + 2.0f * text_height;
 
             // symbol size in pixels
             width = width * resolution / 25.4f;
@@ -565,15 +565,15 @@ namespace VelreRix.Forms_Control_EAN
                     {
                         drawingContext.FillRectangle(finalBrush,
                             new RectangleF(_marginX + text_distance + i * module_w,
-                                            _marginY + toutervalue,
+                                            _marginY + text_height,
                                             counter * module_w,
-                                            module_h + toutervalue / 2.0f));
+                                            module_h + text_height / 2.0f));
                     }
                     else
                     {
                         drawingContext.FillRectangle(finalBrush,
                             new RectangleF(_marginX + text_distance + i * module_w,
-                                            _marginY + toutervalue,
+                                            _marginY + text_height,
                                             counter * module_w,
                                             module_h));
                     }
@@ -606,9 +606,9 @@ namespace VelreRix.Forms_Control_EAN
                         drawingContext.FillRectangle(
                             finalBrush,
                             new RectangleF(basex_addon + i * module_w,
-                                            _marginY + 2.0f * toutervalue,
+                                            _marginY + 2.0f * text_height,
                                             counter * module_w,
-                                            module_h - toutervalue / 2.0f));
+                                            module_h - text_height / 2.0f));
 
                         i += (counter - 1);
                     }
@@ -628,7 +628,7 @@ namespace VelreRix.Forms_Control_EAN
                     {
                         // addon has exactly five characters here, so j stays within 0..4.
                         string str = new string(addon[j], 1);
-                        drawingContext.DrawString(str, font, finalBrush, new PointF(basex_addon + i * module_w, _marginY + toutervalue));
+                        drawingContext.DrawString(str, font, finalBrush, new PointF(basex_addon + i * module_w, _marginY + text_height));
                         j++;
                     }
                 }
@@ -636,7 +636,7 @@ namespace VelreRix.Forms_Control_EAN
 
             // Digit labels start after the 3-module left guard and sit directly under the data
             // bars.
-            PointF pt = new PointF(_marginX + text_distance + 3.0f * module_w, _marginY + toutervalue + module_h);
+            PointF pt = new PointF(_marginX + text_distance + 3.0f * module_w, _marginY + text_height + module_h);
             for (int i = 0; i < 13; i++)
             {
                 string str = new string(pattern[i], 1);
@@ -660,12 +660,12 @@ namespace VelreRix.Forms_Control_EAN
                 }
             }
 
-            Font followers = new Font("Arial",
-                                      7.0f * (module_w / 0.33f));
+            Font captionFont = new Font("Arial",
+                                        7.0f * (module_w / 0.33f));
 
-            // followers
+            // caption and price
             drawingContext.DrawString("ISBN " + data,
-                                      followers,
+                                      captionFont,
                                       finalBrush,
                                       new PointF(_marginX + text_distance, _marginY));
             // The price is printed only when an addon exists, since its position is basex_addon,
@@ -673,7 +673,7 @@ namespace VelreRix.Forms_Control_EAN
             if (price.Length > 0 && addonPattern != null)
             {
                 drawingContext.DrawString(price.Substring(0, Math.Min(price.Length, 10)),
-                                          followers,
+                                          captionFont,
                                           finalBrush,
                                           new PointF(basex_addon,
                                                     _marginY));
@@ -682,7 +682,7 @@ namespace VelreRix.Forms_Control_EAN
             drawingContext.Dispose();
             finalBrush.Dispose();
             font.Dispose();
-            followers.Dispose();
+            captionFont.Dispose();
             return symbol;
         }
 
@@ -734,7 +734,7 @@ namespace VelreRix.Forms_Control_EAN
 
             float symbol_font_size = 10.0f * (module_w / 0.33f);            // pt
             float text_distance = 3.0f * (module_w / 0.33f);                // mm
-            float toutervalue = 0.35277778f * symbol_font_size;             // mm (1pt = 0.35277778mm)
+            float text_height = 0.35277778f * symbol_font_size;             // mm (1pt = 0.35277778mm)
 
             // symbol size in mm
             float width = PATLEN_EAN13 * module_w + text_distance + 2.0f * _marginX;
@@ -744,7 +744,7 @@ namespace VelreRix.Forms_Control_EAN
             }
             // The same two text heights as the ISBN-10 layout: the caption above and the digits
             // below.
-            float height = module_h + 2.0f * _marginY + 2.0f * toutervalue;
+            float height = module_h + 2.0f * _marginY + 2.0f * text_height;
 
             // symbol size in pixels
             width = width * resolution / 25.4f;
@@ -789,15 +789,15 @@ namespace VelreRix.Forms_Control_EAN
                     {
                         drawingContext.FillRectangle(finalBrush,
                             new RectangleF(_marginX + text_distance + i * module_w,
-                                            _marginY + toutervalue,
+                                            _marginY + text_height,
                                             counter * module_w,
-                                            module_h + toutervalue / 2.0f));
+                                            module_h + text_height / 2.0f));
                     }
                     else
                     {
                         drawingContext.FillRectangle(finalBrush,
                             new RectangleF(_marginX + text_distance + i * module_w,
-                                            _marginY + toutervalue,
+                                            _marginY + text_height,
                                             counter * module_w,
                                             module_h));
                     }
@@ -828,9 +828,9 @@ namespace VelreRix.Forms_Control_EAN
                         drawingContext.FillRectangle(
                             finalBrush,
                             new RectangleF(basex_addon + i * module_w,
-                                            _marginY + 2.0f * toutervalue,
+                                            _marginY + 2.0f * text_height,
                                             counter * module_w,
-                                            module_h - toutervalue / 2.0f));
+                                            module_h - text_height / 2.0f));
 
                         i += (counter - 1);
                     }
@@ -847,13 +847,13 @@ namespace VelreRix.Forms_Control_EAN
                         || i == 3 + 9 * 4)
                     {
                         string str = new string(addon[j], 1);
-                        drawingContext.DrawString(str, font, finalBrush, new PointF(basex_addon + i * module_w, _marginY + toutervalue));
+                        drawingContext.DrawString(str, font, finalBrush, new PointF(basex_addon + i * module_w, _marginY + text_height));
                         j++;
                     }
                 }
             }
 
-            PointF pt = new PointF(_marginX + text_distance + 3.0f * module_w, _marginY + toutervalue + module_h);
+            PointF pt = new PointF(_marginX + text_distance + 3.0f * module_w, _marginY + text_height + module_h);
             for (int i = 0; i < 13; i++)
             {
                 string str = new string(pattern[i], 1);
@@ -873,19 +873,19 @@ namespace VelreRix.Forms_Control_EAN
                 }
             }
 
-            Font followers = new Font("Arial",
-                                      7.0f * (module_w / 0.33f));
+            Font captionFont = new Font("Arial",
+                                        7.0f * (module_w / 0.33f));
 
-            // followers
+            // caption and price
             drawingContext.DrawString("ISBN " + data,
-                                      followers,
+                                      captionFont,
                                       finalBrush,
                                       new PointF(_marginX + text_distance, 
                                                 _marginY));
             if (price.Length > 0  && addonPattern != null)
             {
                 drawingContext.DrawString(price.Substring(0, Math.Min(price.Length, 10)),
-                                          followers,
+                                          captionFont,
                                           finalBrush,
                                           new PointF(basex_addon,
                                                     _marginY));
@@ -894,7 +894,7 @@ namespace VelreRix.Forms_Control_EAN
             drawingContext.Dispose();
             finalBrush.Dispose();
             font.Dispose();
-            followers.Dispose();
+            captionFont.Dispose();
             return symbol;
         }
 
@@ -931,13 +931,13 @@ namespace VelreRix.Forms_Control_EAN
             }
 
             float symbol_font_size = 10.0f * (module_w / 0.33f);            // pt
-            float toutervalue = 0.35277778f * symbol_font_size;             // mm (1pt = 0.35277778mm)
+            float text_height = 0.35277778f * symbol_font_size;             // mm (1pt = 0.35277778mm)
 
             // symbol size in mm
             float width = PATLEN_EAN8 * module_w + 2.0f * _marginX;
             // Only one text height, for the digits below. EAN-8 has no caption, so the bars start
             // at _marginY.
-            float height = module_h + 2.0f * _marginY + toutervalue;
+            float height = module_h + 2.0f * _marginY + text_height;
 
             // symbol size in pixels
             width = width * resolution / 25.4f;
@@ -986,7 +986,7 @@ namespace VelreRix.Forms_Control_EAN
                             new RectangleF(_marginX + i * module_w,
                                            _marginY,
                                            counter * module_w,
-                                           module_h + toutervalue / 2.0f));
+                                           module_h + text_height / 2.0f));
                     }
                     else
                     {
@@ -1055,12 +1055,12 @@ namespace VelreRix.Forms_Control_EAN
 
             float symbol_font_size = 10.0f * (module_w / 0.33f);            // pt
             float text_distance = 3.0f * (module_w / 0.33f);                // mm
-            float toutervalue = 0.35277778f * symbol_font_size;             // mm (1pt = 0.35277778mm)
+            float text_height = 0.35277778f * symbol_font_size;             // mm (1pt = 0.35277778mm)
 
             // symbol size in mm
             float width = PATLEN_EAN13 * module_w + text_distance + 2.0f * _marginX;
             // One text height for the digit line. Without a caption the bars start at _marginY.
-            float height = module_h + 2.0f * _marginY + toutervalue;
+            float height = module_h + 2.0f * _marginY + text_height;
 
             // symbol size in pixels
             width = width * resolution / 25.4f;
@@ -1107,7 +1107,7 @@ namespace VelreRix.Forms_Control_EAN
                             new RectangleF(_marginX + text_distance + i * module_w,
                                             _marginY,
                                             counter * module_w,
-                                            module_h + toutervalue / 2.0f));
+                                            module_h + text_height / 2.0f));
                     }
                     else
                     {
